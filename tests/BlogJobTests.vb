@@ -22,12 +22,12 @@ Public Class BlogJobTests
 
     Private Function top(ByVal id As String, ByVal password As String, ByVal blog_name As String) As FrmTop
         Dim frm As New FrmTop
+        frm.Show()
         frm.numBlogId.Value = 1
         frm.txtId.Text = id
         frm.txtPassword.Text = password
         frm.txtBlogName.Text = blog_name
         frm.numUploadSize.Value = DF_UPLOAD_SIZE
-        Dim handle As IntPtr = frm.lvImages.Handle 'Mono の ListView はハンドルができてから選択を持つ
         Return frm
     End Function
 
@@ -77,6 +77,7 @@ Public Class BlogJobTests
         Assert.Contains(DF_URL_USR + "tblog/img00.jpg" + vbCrLf, frm.txtMessage.Text)
         Assert.DoesNotContain("ブログにありません", frm.txtMessage.Text)
         Assert.False(frm.frmProgress.Visible)
+        Assert.Equal("img21.jpg", frm.frmProgress.lblFname.Text)
 
         frm.image_list()
         Assert.Equal(22, frm.lvImages.Items.Count)

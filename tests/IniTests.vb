@@ -33,4 +33,26 @@ Public Class IniTests
         Assert.False(read_ini_file(fname, keys, ht))
         Assert.Equal(0, read_ini_int(fname, "account.blog_id.int"))
     End Sub
+
+    <Fact>
+    Public Sub TheMainWindowKeepsItsSettingsInTheIniFile()
+        ApplicationPath = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Directory.CreateDirectory(ApplicationPath)
+        Dim frm As New FrmTop
+        frm.Show()
+        Assert.Equal(DF_UPLOAD_SIZE, frm.numUploadSize.Value)
+        frm.txtId.Text = "taro"
+        frm.numUploadSize.Value = 300
+        frm.chkRewrite.Checked = True
+        frm.Close()
+
+        Dim again As New FrmTop
+        again.Show()
+        Assert.Equal("taro", again.txtId.Text)
+        Assert.Equal(300, again.numUploadSize.Value)
+        Assert.True(again.chkRewrite.Checked)
+        again.Dispose()
+        Directory.Delete(ApplicationPath, True)
+        ApplicationPath = ""
+    End Sub
 End Class
