@@ -172,7 +172,14 @@ Public Class ClassReadLog
             '************************************************************************** 
             Dim stream As System.IO.Stream = response.GetResponseStream()
             Dim reader As New System.IO.BinaryReader(stream)
-            rc = reader.ReadBytes(response.ContentLength)
+            If response.ContentLength < 0 Then
+                '長さのない応答（chunked など）は終わりまで読む
+                Dim mem As New System.IO.MemoryStream()
+                stream.CopyTo(mem)
+                rc = mem.ToArray()
+            Else
+                rc = reader.ReadBytes(response.ContentLength)
+            End If
 
             '************************************************************************** 
             ''リソースを解放する 
@@ -348,8 +355,8 @@ Public Class ClassReadLog
         Dim result As Boolean = False
         Dim postlist As Hashtable = New Hashtable()
 
-        ' The field posted is the instance's blog_name.
-        postlist("change_blog_id") = Me.blog_name
+        ' The field posted is the blog_name argument.
+        postlist("change_blog_id") = blog_name
 
         htmlstr = HttpPost(DF_URL_SELECT_BLOG, postlist, cc)
         If htmlstr = "" Then
@@ -702,8 +709,7 @@ Public Class ClassReadLog
         If flag_rewrite = False Then
             last_rewrite = ""
         End If
-        Header = "--" & boundary & "--" & vbCrLf & _
-                    "Content-Disposition: form-data; name=""img_rewrite""" & vbCrLf & _
+        Header = "Content-Disposition: form-data; name=""img_rewrite""" & vbCrLf & _
                     vbCrLf & last_rewrite & vbCrLf & _
                     "--" & boundary & vbCrLf & _
                     "Content-Disposition: form-data; name=""resize""" & vbCrLf & _
@@ -807,6 +813,10 @@ Public Class ClassReadLog
 
             returlMsg = "転送中にエラーが発生しました" & vbCrLf & ex.Message
         Finally
+            '送信の途中で失敗しても、開いたファイルを閉じる
+            For i = 0 To upFileStream.GetUpperBound(0)
+                If Not (upFileStream(i) Is Nothing) Then upFileStream(i).Close()
+            Next
         End Try
 
         Return returlMsg

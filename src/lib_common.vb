@@ -152,8 +152,11 @@ Module lib_common
 	'画像ファイルの読み込み
 	Public Function read_bmp(ByVal fname As String) As Bitmap
 		Dim tmp As New System.IO.FileStream(fname, IO.FileMode.Open, IO.FileAccess.Read)
-		Dim rval As Bitmap = Image.FromStream(tmp)
+		'画像は読み込んだストリームを使い続けるので、メモリに写してファイルだけ閉じる
+		Dim mem As New System.IO.MemoryStream()
+		tmp.CopyTo(mem)
 		tmp.Close()
+		Dim rval As Bitmap = Image.FromStream(mem)
 		Return rval
 	End Function
 

@@ -190,12 +190,15 @@ Public Module Server
             body = latin1.GetString(ms.ToArray())
         End Using
         Dim boundary As String = req.ContentType.Substring(req.ContentType.IndexOf("boundary=") + 9)
+        '終端の区切り（--boundary--）より後は読まない
+        Dim close_at As Integer = body.IndexOf("--" + boundary + "--")
+        If close_at >= 0 Then body = body.Substring(0, close_at)
         Dim rewrite As Boolean = False
         Dim files As New List(Of StoredImage)
         For Each part As String In body.Split(New String() {"--" + boundary}, StringSplitOptions.None)
             If part.StartsWith(vbCrLf) Then part = part.Substring(2)
             If part.EndsWith(vbCrLf) Then part = part.Substring(0, part.Length - 2)
-            'ヘッダの終わり（コロンのない行、たとえば前に置かれた終端の "--" はヘッダとして読まない）
+            'ヘッダの終わり
             Dim head_end As Integer = part.IndexOf(vbCrLf + vbCrLf)
             If head_end < 0 Then Continue For
             Dim name As String = header_param(part.Substring(0, head_end), "name")
@@ -219,11 +222,11 @@ Public Module Server
         Next
     End Sub
 
-    'Content-Disposition の行から ; key="value" の値を取り出す（コロンのない行は読まない）
+    'Content-Disposition の行から ; key="value" の値を取り出す
     Private Function header_param(ByVal heads As String, ByVal key As String) As String
         For Each line As String In heads.Split(New String() {vbCrLf}, StringSplitOptions.None)
             Dim pos As Integer = line.IndexOf("; " + key + "=""")
-            If line.Contains(":") AndAlso pos >= 0 Then
+            If pos >= 0 Then
                 pos += key.Length + 4
                 Return line.Substring(pos, line.IndexOf("""", pos) - pos)
             End If
