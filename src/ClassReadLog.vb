@@ -33,7 +33,7 @@ Public Class ClassReadLog
     Public blog_name As String = ""
     Public flag_rewrite As Boolean = False
     Public resize As Boolean = False
-    Public width As Integer = 350
+    Public width As Integer = DF_SMALL_WIDTH
     Public rotate As Integer = 0
     ''' <summary>
     ''' The cookie-aware GET and POST use this encoding to decode responses, and to encode and
@@ -70,7 +70,7 @@ Public Class ClassReadLog
     Public Function ExistsImage(ByVal url As String, ByVal cc As CookieContainer, _
                                 ByRef fsize As Long, ByRef fdate As Date) As Boolean
         Dim req As HttpWebRequest = DirectCast(WebRequest.Create(url), HttpWebRequest)
-        req.Timeout = 30000
+        req.Timeout = DF_GET_REQUEST_TIMEOUT
         If (cc IsNot Nothing) Then
             req.CookieContainer = cc
         End If
@@ -123,7 +123,7 @@ Public Class ClassReadLog
         'URL指定とGET指定でリクエストを作成し、応答を取得 
         '************************************************************************** 
         Dim request As HttpWebRequest = CType(WebRequest.Create(url), HttpWebRequest)
-        request.Timeout = 30000
+        request.Timeout = DF_GET_REQUEST_TIMEOUT
 
         Dim response As WebResponse = Nothing
         Try
@@ -161,7 +161,7 @@ Public Class ClassReadLog
         'URL指定とGET指定でリクエストを作成し、応答を取得 
         Dim rc As Byte()
         Dim request As HttpWebRequest = CType(WebRequest.Create(url), HttpWebRequest)
-        request.Timeout = 30000
+        request.Timeout = DF_GET_REQUEST_TIMEOUT
 
         Try
             Dim response As WebResponse = Nothing
@@ -204,7 +204,7 @@ Public Class ClassReadLog
     Public Function HttpGet(ByVal url As String, ByVal cc As CookieContainer) As String
         'URL指定とGET指定でリクエストを作成し、応答を取得 
         Dim request As HttpWebRequest = CType(WebRequest.Create(url), HttpWebRequest)
-        request.Timeout = 30000
+        request.Timeout = DF_GET_REQUEST_TIMEOUT
         If (cc IsNot Nothing) Then
             request.CookieContainer = cc
         End If
