@@ -622,7 +622,7 @@ Public Class ClassReadLog
     Private Function upload_image(ByVal filePath() As String, ByRef cc As CookieContainer, _
                                   ByVal top_no As Integer, ByVal total_no As Integer, _
                                   Optional ByVal flag_rewrite As Boolean = True) As String
-        Dim returlMsg As String = ""
+        Dim returnMsg As String = ""
 
         Dim i, length As Integer
         Dim contentType As String
@@ -761,8 +761,8 @@ Public Class ClassReadLog
         ' This returns before any request stream is opened. No file stream is open here, because
         ' none passed the check.
         If attach_cnt <= 0 Then
-            returlMsg = "転送できるファイルが存在しません"
-            Return returlMsg
+            returnMsg = "転送できるファイルが存在しません"
+            Return returnMsg
         End If
 
         'データ送信ストリームを取得してデータに送信する
@@ -811,7 +811,7 @@ Public Class ClassReadLog
             Console.WriteLine(ex.Message) '例外メッセージを表示
             _p_frm.disp_message(ex.Message)
 
-            returlMsg = "転送中にエラーが発生しました" & vbCrLf & ex.Message
+            returnMsg = "転送中にエラーが発生しました" & vbCrLf & ex.Message
         Finally
             '送信の途中で失敗しても、開いたファイルを閉じる
             For i = 0 To upFileStream.GetUpperBound(0)
@@ -819,7 +819,7 @@ Public Class ClassReadLog
             Next
         End Try
 
-        Return returlMsg
+        Return returnMsg
     End Function
 
     ''--------------------------------------------------------------------------------

@@ -65,10 +65,10 @@ Public Module Module1
 		End If
 
 		'splash
-		Dim f1 As New FrmSplash
-		f1.StartPosition = FormStartPosition.CenterScreen
+		Dim frm_splash As New FrmSplash
+		frm_splash.StartPosition = FormStartPosition.CenterScreen
 		' ShowDialog blocks, so the main form appears only after the splash closes.
-		f1.ShowDialog()
+		frm_splash.ShowDialog()
 
 		'get pwd
 		ApplicationPath = System.IO.Directory.GetCurrentDirectory
@@ -77,8 +77,8 @@ Public Module Module1
 		enable_save_button = False
 		' enable_save_button is False only while the main form runs. It is set back to True when
 		' the form closes.
-		Dim f2 As FrmTop = New FrmTop
-		Application.Run(f2)
+		Dim frm_top As FrmTop = New FrmTop
+		Application.Run(frm_top)
 		enable_save_button = True
 
 	End Sub

@@ -166,9 +166,9 @@ Module lib_common
 		Dim len As Integer
 		Dim delim As String
 		Dim key As String
-		Dim keys As String()
+		Dim parts As String()
 		Dim sect As String
-		Dim t As String
+		Dim name As String
 		Dim type As String
 		Dim v As Object
 
@@ -185,8 +185,8 @@ Module lib_common
 
 			delim = "."
 			' Keys have the form section.name.type. Keys with fewer than three parts are skipped.
-			keys = Split(key, delim)
-			len = keys.Length
+			parts = Split(key, delim)
+			len = parts.Length
 			If len < 3 Then
 				Continue For
 			End If
@@ -194,9 +194,9 @@ Module lib_common
 			' True once any well-formed key is seen, even if its write throws.
 			rval = True
 
-			sect = keys(0)
-			t = keys(1)
-			type = keys(2)
+			sect = parts(0)
+			name = parts(1)
+			type = parts(2)
 
 			Try
 				' Booleans are written as 1 or 0 so read_ini_file can read them back with
@@ -211,7 +211,7 @@ Module lib_common
 					v = ht(key)
 				End If
 
-				len = WritePrivateProfileString(sect, t, CStr(v), fname)
+				len = WritePrivateProfileString(sect, name, CStr(v), fname)
 			Catch ex As Exception
 			End Try
 
@@ -281,20 +281,20 @@ Module lib_common
 
 			Dim delim As String
 			Dim fkey As String
-			Dim keys() As String
+			Dim parts() As String
 			Dim section As String
-			Dim t As String
+			Dim name As String
 			Dim type As String
 
 			fkey = key(i)
 			delim = "."
-			keys = Split(fkey, delim)
-			If keys.Length < 3 Then
+			parts = Split(fkey, delim)
+			If parts.Length < 3 Then
 				Continue For
 			End If
-			section = keys(0)
-			t = keys(1)
-			type = keys(2)
+			section = parts(0)
+			name = parts(1)
+			type = parts(2)
 
 			v = Nothing
 			If type = "int" Then
@@ -302,14 +302,14 @@ Module lib_common
 				If ht.Contains(fkey) Then
 					value = CInt(ht(fkey))
 				End If
-				v = GetPrivateProfileInt(section, t, value, fname)
+				v = GetPrivateProfileInt(section, name, value, fname)
 
 			ElseIf type = "str" Then
 				Dim value As String = ""
 				If ht.Contains(fkey) Then
 					value = CStr(ht(fkey))
 				End If
-				len = GetPrivateProfileString(section, t, value, buf, buf.Capacity, fname)
+				len = GetPrivateProfileString(section, name, value, buf, buf.Capacity, fname)
 				v = buf.ToString
 
 			ElseIf type = "bool" Then
@@ -319,7 +319,7 @@ Module lib_common
 						value = 1
 					End If
 				End If
-				v = GetPrivateProfileInt(section, t, value, fname)
+				v = GetPrivateProfileInt(section, name, value, fname)
 				' Any nonzero integer in the file reads as True.
 				If CInt(v) <> 0 Then
 					v = True
@@ -420,18 +420,18 @@ Module lib_common
 		If flag Then
 			dirs = IO.Directory.GetDirectories(path)
 			For Each dir In dirs
-				Dim lls As String()
+				Dim sub_files As String()
 
-				lls = get_fname_from_path(dir, pattern, flag)
-				If lls IsNot Nothing Then
-					If lls.Length > 0 Then
+				sub_files = get_fname_from_path(dir, pattern, flag)
+				If sub_files IsNot Nothing Then
+					If sub_files.Length > 0 Then
 						If files Is Nothing Then
 							i = 0
 						Else
 							i = files.Length
 						End If
-						ReDim Preserve files(0 To i + lls.Length - 1)
-						Array.Copy(lls, 0, files, i, lls.Length)
+						ReDim Preserve files(0 To i + sub_files.Length - 1)
+						Array.Copy(sub_files, 0, files, i, sub_files.Length)
 					End If
 				End If
 			Next
