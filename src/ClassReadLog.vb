@@ -314,12 +314,9 @@ Public Class ClassReadLog
         postlist("login_pass") = password
         postlist("action") = "login"
         Dim htmlstr As String
-        Dim url As String
         Dim result As Boolean = False
 
-        url = DF_URL_LOGIN
-
-        htmlstr = HttpPost(url, postlist, cc)
+        htmlstr = HttpPost(DF_URL_LOGIN, postlist, cc)
         If htmlstr = "" Then
             Return result
         End If
@@ -340,7 +337,7 @@ Public Class ClassReadLog
     '' 引数      : cc(in)         ログインしたcookieを受け取る
     '' 返り値    : true(成功), false(失敗)
     Public Function logout(ByVal cc As CookieContainer) As Boolean
-        Dim htmlstr As String = HttpGet(DF_URL_LOGOUT, cc)
+        HttpGet(DF_URL_LOGOUT, cc)
         Dim result As Boolean
         Return result
     End Function
@@ -364,7 +361,6 @@ Public Class ClassReadLog
         End If
         Dim html_lines() As String = htmlstr.Split(vbCrLf)
 
-        Dim lines As List(Of String) = New List(Of String)
         For Each tmp_line As String In html_lines
             ' The blog counts as selected when the returned page contains that link text.
             If tmp_line.IndexOf("ブログを表示する") >= 0 Then
@@ -391,7 +387,6 @@ Public Class ClassReadLog
         End If
 
         Dim html_lines() As String = htmlstring.Split(vbCrLf)
-        Dim lines As List(Of String) = New List(Of String)
         For Each tmp_line As String In html_lines
             ' Two stages are used. The header row sets flag, then the first later line with
             ' <strong> supplies the value. A page without the header gives "".
@@ -651,7 +646,6 @@ Public Class ClassReadLog
         ' The boundary is the TickCount digits. It is shared by the Content-Type header and every
         ' part marker in the body, so both must use the same string.
         request.ContentType = "multipart/form-data; boundary=" & boundary
-        Header = ""
         contentType = "application/octet-stream"
         Header = "--" & boundary & vbCrLf &
         "Content-Disposition: form-data; name=""i""" & vbCrLf &
@@ -877,7 +871,7 @@ Public Class ClassReadLog
             ' delete GET it is checked again with the session, and a file still found is reported
             ' as not deleted.
             If ExistsImage(url, Nothing, fsize, fdate) Then
-                Dim html As String = HttpGet(del_url, cc) '削除
+                HttpGet(del_url, cc) '削除
                 If (ExistsImage(url, cc, fsize, fdate)) Then
                     '削除できていない
                     retmsg = "(x)" + enccd + "は削除できませんでした"

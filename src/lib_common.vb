@@ -20,7 +20,6 @@ Module lib_common
 		Dim dir As String
 		Dim file As String
 		Dim rval As Integer = 0
-		Dim i As Integer
 
 		files = IO.Directory.GetFiles(path, pattern)
 		For Each file In files
@@ -40,8 +39,7 @@ Module lib_common
 		' The folder itself is removed only when it is empty and parent is False. The top folder
 		' passed with parent True is always kept.
 		dirs = IO.Directory.GetFileSystemEntries(path)
-		i = dirs.Length
-		If i = 0 Then
+		If dirs.Length = 0 Then
 			If parent = False Then
 				Try
 					If check = False Then
